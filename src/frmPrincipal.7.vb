@@ -670,6 +670,9 @@ Partial Public Class frmPrincipal
                 .Append(")")
 
             End With
+            ' The name is looked up by concept id rather than taken from the movement row. The
+            ' lookup uses ComaSQL too, so it runs before this row's parameters are added.
+            Dim NombreProducto As String = GetIdNombreProducto(dt.Rows(R - 1).Item("IdConcepto").ToString())
             ComaSQL.Parameters.Clear()
             ComaSQL.Parameters.AddWithValue("@IdSucursal", dt.Rows(R - 1).Item("IdSucursal"))
             ComaSQL.Parameters.AddWithValue("@IdTipoComprobante", dt.Rows(R - 1).Item("IdTipoComprobante"))
@@ -679,8 +682,7 @@ Partial Public Class frmPrincipal
             ComaSQL.Parameters.AddWithValue("@IdProveedor", IdProveedor)
             ComaSQL.Parameters.AddWithValue("@Orden", dt.Rows(R - 1).Item("Orden"))
             ComaSQL.Parameters.AddWithValue("@IdProducto", dt.Rows(R - 1).Item("IdConcepto"))
-            ' The name is looked up by concept id rather than taken from the movement row.
-            ComaSQL.Parameters.AddWithValue("@NombreProducto", GetIdNombreProducto(dt.Rows(R - 1).Item("IdConcepto").ToString()))
+            ComaSQL.Parameters.AddWithValue("@NombreProducto", NombreProducto)
             ComaSQL.Parameters.AddWithValue("@Cantidad", dt.Rows(R - 1).Item("Cantidad"))
             ComaSQL.Parameters.AddWithValue("@Precio", dt.Rows(R - 1).Item("Precio"))
             ComaSQL.Parameters.AddWithValue("@DescRecGeneral", dt.Rows(R - 1).Item("DescRecGeneral"))
