@@ -1,13 +1,6 @@
 ''' <summary>The rules that the migration jobs rest on, each run through the window.</summary>
 Public Class ReglasTests
 
-    Private Shared Function Migrar(s As Servidor, modulo As String, Optional respuesta As DialogResult = DialogResult.Yes) As Ventana
-        Return Ventana.Usar(s, Sub(w)
-                                   w.Marcar(modulo)
-                                   w.Clic("btnDatosSQLServer")
-                               End Sub, respuesta)
-    End Function
-
     <Fact>
     Public Sub TablaComun_MigradaDosVecesActualizaSinDuplicar()
         Using s As New Servidor()
@@ -32,7 +25,7 @@ Public Class ReglasTests
             s.Sembrar("SICAP", "Propietarios", 1, 1, "TipoDocPropietario", "DNI", "NroDocPropietario", 100L, "NombrePropietario", "Conocido")
             s.Sembrar("SICAP", "Propietarios", 2, 2, "TipoDocPropietario", "DNI", "NroDocPropietario", 200L, "NombrePropietario", "Nuevo", "IdLocalidad", DBNull.Value)
 
-            Migrar(s, "chbModuloExpensas")
+            Ventana.Migrar(s, "chbModuloExpensas")
 
             Dim clientes = s.Leer("SICAPv2", "SELECT IdCliente, CodigoCliente, NombreCliente, NroDocCliente, IdLocalidad FROM Clientes ORDER BY IdCliente")
             Assert.Equal(2, clientes.Rows.Count)
@@ -47,7 +40,7 @@ Public Class ReglasTests
             s.Sembrar("SICAPv2", "Clientes", 4, 4)
             s.Sembrar("SICAP", "CtasCtesPropietarios", 1, 2, "TipoDocPropietario", "DNI", "NroDocPropietario", 300L)
 
-            Migrar(s, "chbModuloCtaCte")
+            Ventana.Migrar(s, "chbModuloCtaCte")
 
             Dim nuevo = s.Leer("SICAPv2", "SELECT IdCliente, NombreCliente, TipoDocCliente FROM Clientes WHERE NroDocCliente = 300")
             Assert.Equal({5, "A Definir", "DNI"}, nuevo.Rows.Cast(Of DataRow).Single().ItemArray)
@@ -61,7 +54,7 @@ Public Class ReglasTests
             s.Sembrar("SICAPv2", "Cheques", 1, 1, "Titular", "Viejo")
             s.Sembrar("SICAP", "Cheques", 1, 2, "Titular", "Nuevo", "IdEstadoCheque", "ALTA")
 
-            Dim v = Migrar(s, "chbModuloCtaCte")
+            Dim v = Ventana.Migrar(s, "chbModuloCtaCte")
 
             Assert.Contains("Cheques|2|1|-", v.Filas)
             Assert.Equal("Nuevo", s.Valor("SICAPv2", "SELECT Titular FROM Cheques WHERE NumeroCheque = 1"))
@@ -75,7 +68,7 @@ Public Class ReglasTests
             s.Sembrar("SICAP", "LibrosBancos", 1, 1, "IdTipoMovimiento", "I", "Importe", -150D)
             s.Sembrar("SICAP", "LibrosBancos", 2, 2, "IdTipoMovimiento", "E", "Importe", 150D)
 
-            Dim v = Migrar(s, "chbModuloCtaCte")
+            Dim v = Ventana.Migrar(s, "chbModuloCtaCte")
 
             Assert.Contains("LibrosBancos|2|2|", v.Filas)
             Dim importes = s.Leer("SICAPv2", "SELECT Importe FROM LibrosBancos ORDER BY NumeroMovimiento").Rows.Cast(Of DataRow).Select(Function(r) CDec(r(0)))
@@ -89,7 +82,7 @@ Public Class ReglasTests
             s.Sembrar("SICAPv2", "Bancos", 9, 9)
             s.Sembrar("SICAP", "Bancos", 1, 2, "DebitoDirecto", False)
 
-            Dim v = Migrar(s, "chbModuloCtaCte")
+            Dim v = Ventana.Migrar(s, "chbModuloCtaCte")
 
             Assert.Contains("Bancos|2|3|+", v.Filas)
         End Using
@@ -127,7 +120,7 @@ Public Class ReglasTests
             s.Sembrar("SICAP", "LibrosBancos", 1, 1, "IdSucursal", DBNull.Value)
             s.Sembrar("SICAP", "LibrosBancos", 2, 2)
 
-            Dim v = Migrar(s, "chbModuloCtaCte", respuesta)
+            Dim v = Ventana.Migrar(s, "chbModuloCtaCte", respuesta)
 
             Assert.StartsWith("Problemas SICAP.dbo.LibrosBancos: ", v.Mensajes(0))
             Assert.EndsWith(" ¿ Continua ?", v.Mensajes(0))

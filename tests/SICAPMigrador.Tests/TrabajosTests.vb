@@ -55,10 +55,7 @@ Public Class TrabajosTests
                 s.Sembrar("SICAP", t, 1, 2)
             Next
 
-            Dim v = Ventana.Usar(s, Sub(w)
-                                        w.Marcar(modulo)
-                                        w.Clic("btnDatosSQLServer")
-                                    End Sub)
+            Dim v = Ventana.Migrar(s, modulo)
 
             ' Two concepts in each of two branches give four rows in ProductosSucursales.
             Assert.Equal({Exito}, v.Mensajes)

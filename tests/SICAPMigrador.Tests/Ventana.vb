@@ -43,6 +43,14 @@ Public Class Ventana
         Return v
     End Function
 
+    ''' <summary>Ticks one module box and clicks Iniciar Migracion.</summary>
+    Public Shared Function Migrar(servidor As Servidor, modulo As String, Optional respuesta As DialogResult = DialogResult.Yes) As Ventana
+        Return Usar(servidor, Sub(w)
+                                  w.Marcar(modulo)
+                                  w.Clic("btnDatosSQLServer")
+                              End Sub, respuesta)
+    End Function
+
     Private Sub Responder(sender As Object, e As EventArgs)
         For Each f As Form In Application.OpenForms
             If f.GetType().Name = "MessageBoxForm" AndAlso f.Visible Then
