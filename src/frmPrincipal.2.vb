@@ -74,7 +74,7 @@ Partial Public Class frmPrincipal
     Private Sub cmdDatosSQLServer_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDatosSQLServer.Click
 
         If Not AbrirCnxDestino() Then Exit Sub
-        If Not AbrirCnxFinal() Then Exit Sub
+        If Not AbrirCnxFinal() Then BaseDestino.Close() : Exit Sub
 
         _sql = New SQLServer(GetCadenaFinal())
         _sql.OpenConection()

@@ -101,13 +101,17 @@ Public Class ReglasTests
                                                    w.Escribir("txtBaseFinal", "NoExiste")
                                                    w.Marcar("chbProveedores")
                                                    w.Clic("btnDatosSQLServer")
+                                                   Assert.Equal(0, CInt(s.Valor("SICAPv2", "SELECT count(*) FROM Proveedores")))
+                                                   w.Escribir("txtBaseFinal", "SICAPv2")
+                                                   w.Clic("btnDatosSQLServer")
                                                End Sub)
 
             Assert.StartsWith("Imposible abrir conexion Destino", claveMala.Mensajes.Single())
             Assert.Contains("Login failed for user 'migrador'", claveMala.Mensajes.Single())
-            Assert.StartsWith("Imposible abrir conexion Final", catalogoMalo.Mensajes.Single())
-            Assert.Contains("NoExiste", catalogoMalo.Mensajes.Single())
-            Assert.Equal(0, CInt(s.Valor("SICAPv2", "SELECT count(*) FROM Proveedores")))
+            Assert.StartsWith("Imposible abrir conexion Final", catalogoMalo.Mensajes(0))
+            Assert.Contains("NoExiste", catalogoMalo.Mensajes(0))
+            Assert.Equal(TrabajosTests.Exito, catalogoMalo.Mensajes.Last())
+            Assert.Equal(1, CInt(s.Valor("SICAPv2", "SELECT count(*) FROM Proveedores")))
         End Using
     End Sub
 
