@@ -362,27 +362,17 @@ Partial Public Class frmPrincipal
     ''' Returns the highest IdCliente in Clientes, or 0 when it has no clients.
     ''' </summary>
     Public Function GetCodigoMaximo() As Int64
-        Dim Myparams As New System.Text.StringBuilder("")
         Dim sqlDa As New SqlClient.SqlDataAdapter
-        With Myparams
-            .Length = 0
-            .Append("SELECT MAX(IdCliente) AS IdCliente FROM Clientes")
-        End With
-
         Dim dtID As New DataTable()
 
         ComaSQL.Connection = BaseFinal
-        ComaSQL.CommandText = Myparams.ToString
+        ComaSQL.CommandText = "SELECT MAX(IdCliente) AS IdCliente FROM Clientes"
         sqlDa.SelectCommand = ComaSQL
         sqlDa.Fill(dtID)
 
-        Dim RegistrosDevueltos As Int64 = 0
-
-        ' MAX over an empty table gives a NULL, which converts to an empty string.
-        If Not String.IsNullOrEmpty(dtID.Rows(0).Item("IdCliente").ToString) Then
-            RegistrosDevueltos = Int64.Parse(dtID.Rows(0).Item("IdCliente").ToString)
-        End If
-        Return RegistrosDevueltos
+        ' MAX over an empty table gives a NULL.
+        If IsDBNull(dtID.Rows(0).Item("IdCliente")) Then Return 0
+        Return CLng(dtID.Rows(0).Item("IdCliente"))
     End Function
     ''' <summary>
     ''' Counts rows by loading the whole table into memory. The table name is concatenated into the

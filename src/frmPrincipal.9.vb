@@ -432,7 +432,6 @@ Partial Public Class frmPrincipal
     Public Sub MigrarTablaCuentasMovimientos(ByRef TablaActual As Long)
 
         Dim SqlStr As String
-        Dim _texto As New StringBuilder("")
         Dim Com As New SqlDataAdapter
 
         Dim i As Long
@@ -488,18 +487,12 @@ Partial Public Class frmPrincipal
                 End If
             Next
 
-            With _texto
-                .Length = 0 : .Append("INSERT INTO Compras (" & sColumnas & ") VALUES (" & sValores & ")")
-            End With
-
-            SqlStr = _texto.ToString
+            SqlStr = "INSERT INTO Compras (" & sColumnas & ") VALUES (" & sValores & ")"
             ComaSQL.CommandType = CommandType.Text
             ComaSQL.CommandText = SqlStr
 
             Try
-                If SqlStr <> "" Then
-                    ComaSQL.ExecuteNonQuery()
-                End If
+                ComaSQL.ExecuteNonQuery()
             Catch ex As Exception
 
                 If MessageBox.Show("Problemas " & lblTablaActual.Text & ": " & ex.Message & vbCr & SqlStr & vbCr & vbCr & " ¿ Continua ?", Text, MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1) = Windows.Forms.DialogResult.No Then
