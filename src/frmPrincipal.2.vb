@@ -77,7 +77,6 @@ Partial Public Class frmPrincipal
         If Not AbrirCnxFinal() Then BaseDestino.Close() : Exit Sub
 
         _sql = New SQLServer(GetCadenaFinal())
-        _sql.OpenConection()
 
         ' Each figure must equal the number of IndicadorMigracionSQLServer calls its module makes.
         ' Otherwise the table count is wrong and the percentage can pass 100, which a ProgressBar
@@ -106,6 +105,7 @@ Partial Public Class frmPrincipal
         blnError = False
         CancelarProceso = False
         Try
+            _sql.OpenConection()
             ' One counter is passed ByRef through every selected module, so progress keeps
             ' counting across modules instead of restarting.
             Dim TablaActual As Long = 0
@@ -241,7 +241,9 @@ Partial Public Class frmPrincipal
 
             Cursor = Cursors.Default
         Catch ex As Exception
-            Throw New Exception(ex.Message)
+            BaseFinal.Close()
+            _sql.CloseConection()
+            MsgBox("Problemas: " + ex.Message)
         Finally
             Cursor = Cursors.Default
         End Try

@@ -375,7 +375,7 @@ Partial Public Class frmPrincipal
             ComaSQL.Parameters.Clear()
             ComaSQL.Parameters.AddWithValue("@IdLocalidad", Dtb.Rows(i - 1).Item("IdLocalidad"))
             ComaSQL.Parameters.AddWithValue("@NombreLocalidad", Dtb.Rows(i - 1).Item("NombreLocalidad").ToString)
-            If Not Dtb.Rows(i - 1).Item("IdProvincia").ToString Is Nothing Then
+            If Not Dtb.Rows(i - 1).Item("IdProvincia") Is DBNull.Value Then
                 ComaSQL.Parameters.AddWithValue("@IdProvincia", Dtb.Rows(i - 1).Item("IdProvincia").ToString)
             End If
             If Not blnExiste Then
@@ -389,7 +389,7 @@ Partial Public Class frmPrincipal
                     .Append("VALUES(")
                     .Append("@IdLocalidad, ")
 
-                    If Dtb.Rows(i - 1).Item("IdProvincia").ToString Is Nothing Then
+                    If Dtb.Rows(i - 1).Item("IdProvincia") Is DBNull.Value Then
                         .Append("null, ")
                     Else
                         .Append("@IdProvincia, ")
@@ -403,7 +403,7 @@ Partial Public Class frmPrincipal
                     .Append(" UPDATE  ")
                     .Append("Localidades  ")
                     .Append("SET  ")
-                    If Dtb.Rows(i - 1).Item("IdProvincia").ToString Is Nothing Then
+                    If Dtb.Rows(i - 1).Item("IdProvincia") Is DBNull.Value Then
                         .Append("IdProvincia = null, ")
                     Else
                         .Append("IdProvincia = @IdProvincia, ")
@@ -490,8 +490,8 @@ Partial Public Class frmPrincipal
             ComaSQL.Parameters.AddWithValue("@Telefono", dtb.Rows(i - 1).Item("Telefono").ToString)
             ComaSQL.Parameters.AddWithValue("@Celular", dtb.Rows(i - 1).Item("Celular").ToString)
             ComaSQL.Parameters.AddWithValue("@CorreoElectronico", dtb.Rows(i - 1).Item("CorreoElectronico").ToString)
-            ComaSQL.Parameters.AddWithValue("@FechaNacimiento", dtb.Rows(i - 1).Item("FechaNacimiento").ToString)
-            ComaSQL.Parameters.AddWithValue("@FechaAlta", dtb.Rows(i - 1).Item("FechaAlta").ToString)
+            ComaSQL.Parameters.AddWithValue("@FechaNacimiento", dtb.Rows(i - 1).Item("FechaNacimiento"))
+            ComaSQL.Parameters.AddWithValue("@FechaAlta", dtb.Rows(i - 1).Item("FechaAlta"))
             ComaSQL.Parameters.AddWithValue("@Observacion", dtb.Rows(i - 1).Item("Observacion").ToString)
             ComaSQL.Parameters.AddWithValue("@Activo", dtb.Rows(i - 1).Item("Activo").ToString)
             ' @IdLocalidad is added only when the source value is non-empty, and the SQL below

@@ -137,7 +137,7 @@ Partial Public Class frmPrincipal
                         .Append("'', ")
                         .Append("2000, ")
                         .Append("'', ")
-                        .Append("'" & Date.Today & "', ")
+                        .Append("'" & ObtenerFecha(Date.Today, False) & "', ")
                         .Append("'', ")
                         .Append("'', ")
                         .Append("'', ")
@@ -147,7 +147,7 @@ Partial Public Class frmPrincipal
                         .Append("'', ")
                         .AppendLine("NULL, ")
                         .Append("'', ")
-                        .Append("'" & Date.Today & "', ")
+                        .Append("'" & ObtenerFecha(Date.Today, False) & "', ")
                         .Append("0, ")
                         .Append("null, ")
                         .Append("1, ")
@@ -406,8 +406,12 @@ Partial Public Class frmPrincipal
                     .AppendFormat("           ,{0}", dt1.Rows(CursorCtasCtesProp - 1).Item("CentroEmisor").ToString())
                     .AppendFormat("           ,{0}", dt1.Rows(CursorCtasCtesProp - 1).Item("NumeroComprobante").ToString())
                     .AppendFormat("           ,{0}", dt1.Rows(CursorCtasCtesProp - 1).Item("CuotaNumero").ToString())
-                    .AppendFormat("           ,'{0}'", dt1.Rows(CursorCtasCtesProp - 1).Item("Fecha").ToString())
-                    .AppendFormat("           ,'{0}'", dt1.Rows(CursorCtasCtesProp - 1).Item("FechaVencimiento").ToString())
+                    .AppendFormat("           ,'{0}'", ObtenerFecha(CDate(dt1.Rows(CursorCtasCtesProp - 1).Item("Fecha").ToString()), True))
+                    If String.IsNullOrEmpty(dt1.Rows(CursorCtasCtesProp - 1).Item("FechaVencimiento").ToString()) Then
+                        .AppendFormat("           ,null")
+                    Else
+                        .AppendFormat("           ,'{0}'", ObtenerFecha(CDate(dt1.Rows(CursorCtasCtesProp - 1).Item("FechaVencimiento").ToString()), True))
+                    End If
                     .AppendFormat("           ,{0}", dt1.Rows(CursorCtasCtesProp - 1).Item("ImporteCuota").ToString())
                     .AppendFormat("           ,{0}", dt1.Rows(CursorCtasCtesProp - 1).Item("SaldoCuota").ToString())
                     .AppendFormat("           ,{0}", dt1.Rows(CursorCtasCtesProp - 1).Item("IdFormasPago").ToString())

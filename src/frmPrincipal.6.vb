@@ -130,8 +130,16 @@ Partial Public Class frmPrincipal
                         .AppendFormat("           ,{0}", TablaDatos.Rows(i - 1).Item("IdBanco").ToString())
                         .AppendFormat("           ,{0}", TablaDatos.Rows(i - 1).Item("IdBancoSucursal").ToString())
                         .AppendFormat("           ,{0}", TablaDatos.Rows(i - 1).Item("idLocalidad").ToString())
-                        .AppendFormat("           ,'{0}'", TablaDatos.Rows(i - 1).Item("FechaEmision").ToString().Replace("'", "''"))
-                        .AppendFormat("           ,'{0}'", TablaDatos.Rows(i - 1).Item("FechaCobro").ToString().Replace("'", "''"))
+                        If String.IsNullOrEmpty(TablaDatos.Rows(i - 1).Item("FechaEmision").ToString()) Then
+                            .Append("           ,null")
+                        Else
+                            .AppendFormat("           ,'{0}'", ObtenerFecha(CDate(TablaDatos.Rows(i - 1).Item("FechaEmision").ToString()), False))
+                        End If
+                        If String.IsNullOrEmpty(TablaDatos.Rows(i - 1).Item("FechaCobro").ToString()) Then
+                            .Append("           ,null")
+                        Else
+                            .AppendFormat("           ,'{0}'", ObtenerFecha(CDate(TablaDatos.Rows(i - 1).Item("FechaCobro").ToString()), False))
+                        End If
                         .AppendFormat("           ,'{0}'", TablaDatos.Rows(i - 1).Item("Titular").ToString().Replace("'", "''"))
                         .AppendFormat("           ,{0}", TablaDatos.Rows(i - 1).Item("Importe").ToString())
 

@@ -172,7 +172,7 @@ Partial Public Class frmPrincipal
                     ' Boolean.Parse runs outside the Try below. A value that does not parse, such
                     ' as an empty string from a null, aborts the whole migration without the
                     ' continue prompt.
-                    If Boolean.Parse(dt.Rows(R - 1).Item("EsNoGravado").ToString()) Then
+                    If Not Boolean.Parse(dt.Rows(R - 1).Item("EsNoGravado").ToString()) Then
                         .AppendLine(",21")
                     Else
                         .AppendLine(",0")

@@ -116,7 +116,7 @@ Partial Public Class frmPrincipal
                 .Append(" , " & Parametro("@Orden", Tabla.Rows(i - 1).Item("Orden")))
                 .Append(" , " & Parametro("@IdConcepto", Tabla.Rows(i - 1).Item("IdConcepto")))
                 .Append(" , " & Parametro("@ImporteALiquidar", Tabla.Rows(i - 1).Item("ImporteALiquidar")))
-                .Append(" , " & Parametro("@FechaLiquidacion", Tabla.Rows(i - 1).Item("FechaLiquidacion").ToString))
+                .Append(" , " & Parametro("@FechaLiquidacion", Tabla.Rows(i - 1).Item("FechaLiquidacion")))
                 .Append(" ," & Parametro("@Liquidado", Tabla.Rows(i - 1).Item("Liquidado").ToString))
                 .Append(" , " & Parametro("@PeriodoLiquidacion", Tabla.Rows(i - 1).Item("PeriodoLiquidacion").ToString))
 
@@ -256,13 +256,13 @@ Partial Public Class frmPrincipal
                 .Append("           ," & Parametro("@Letra", Tabla.Rows(i - 1).Item("Letra").ToString))
                 .Append("           ," & Parametro("@CentroEmisor", Tabla.Rows(i - 1).Item("CentroEmisor")))
                 .Append("           ," & Parametro("@NumeroComprobante", Tabla.Rows(i - 1).Item("NumeroComprobante")))
-                .Append("           ," & Parametro("@Fecha", Tabla.Rows(i - 1).Item("Fecha").ToString))
+                .Append("           ," & Parametro("@Fecha", Tabla.Rows(i - 1).Item("Fecha")))
                 ' DBNull.ToString gives an empty string, so a missing source date becomes a
                 ' literal null instead of an empty-string parameter.
                 If String.IsNullOrEmpty(Tabla.Rows(i - 1).Item("FechaVencimiento").ToString) Then
                     .AppendFormat("           ,null")
                 Else
-                    .Append("           ," & Parametro("@FechaVencimiento", Tabla.Rows(i - 1).Item("FechaVencimiento").ToString))
+                    .Append("           ," & Parametro("@FechaVencimiento", Tabla.Rows(i - 1).Item("FechaVencimiento")))
                 End If
 
                 .Append("           ," & Parametro("@ImporteTotal", Tabla.Rows(i - 1).Item("ImporteTotal")))
@@ -293,9 +293,8 @@ Partial Public Class frmPrincipal
                 .Append("           ," & Parametro("@IdEstadoComprobante", Tabla.Rows(i - 1).Item("IdEstadoComprobante").ToString))
                 .Append("           ," & Parametro("@IdUsuario", Tabla.Rows(i - 1).Item("IdUsuario").ToString))
 
-                ' FechaActualizacion is the migration time, not a source value, formatted as text
-                ' with the current culture.
-                .AppendFormat("           ,'{0}'", Date.Now)
+                ' FechaActualizacion is the migration time, not a source value.
+                .AppendFormat("           ,'{0}'", ObtenerFecha(Date.Now, True))
 
                 ' MetodoGrabacion and IdFuncion are fixed for every migrated row.
                 .AppendLine(" ,'M'")
@@ -413,8 +412,8 @@ Partial Public Class frmPrincipal
                 .Append("           ," & Parametro("@CuotaNumero", Tabla.Rows(i - 1).Item("CuotaNumero")))
                 .AppendFormat("           ,{0}", IdProveedor)
 
-                .Append("           ," & Parametro("@Fecha", Tabla.Rows(i - 1).Item("Fecha").ToString))
-                .Append("           ," & Parametro("@FechaVencimiento", Tabla.Rows(i - 1).Item("FechaVencimiento").ToString))
+                .Append("           ," & Parametro("@Fecha", Tabla.Rows(i - 1).Item("Fecha")))
+                .Append("           ," & Parametro("@FechaVencimiento", Tabla.Rows(i - 1).Item("FechaVencimiento")))
                 .Append("           ," & Parametro("@ImporteCuota", Tabla.Rows(i - 1).Item("ImporteCuota")))
                 .Append("           ," & Parametro("@SaldoCuota", Tabla.Rows(i - 1).Item("SaldoCuota")))
                 .Append("           ," & Parametro("@IdFormasPago", Tabla.Rows(i - 1).Item("IdFormasPago")))

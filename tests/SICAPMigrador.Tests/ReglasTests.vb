@@ -115,6 +115,63 @@ Public Class ReglasTests
         End Using
     End Sub
 
+    ''' <summary>A source value that is NULL stays NULL in the destination, in every module.</summary>
+    <Fact>
+    Public Sub ValorNulo_LlegaNuloAlDestino()
+        Using s As New Servidor()
+            s.Sembrar("SICAP", "Localidades", 1, 1, "IdProvincia", DBNull.Value)
+            s.Sembrar("SICAP", "Visitantes", 1, 1, "FechaNacimiento", DBNull.Value)
+            s.Sembrar("SICAP", "CtasCtesPropietariosPagos", 1, 1, "FechaVencimiento", DBNull.Value)
+            s.Sembrar("SICAP", "Cheques", 1, 1, "FechaCobro", DBNull.Value)
+            s.Sembrar("SICAP", "CuentasCorrientesProvPagos", 1, 1, "FechaVencimiento", DBNull.Value)
+            s.Sembrar("SICAP", "MovimientosLiquidaciones", 1, 1, "FechaLiquidacion", DBNull.Value)
+
+            Dim v = Ventana.Usar(s, Sub(w)
+                                        w.Marcar("chbGeneral")
+                                        w.Marcar("chbModuloCtaCte")
+                                        w.Marcar("chbModuloCtaCteProv")
+                                        w.Clic("btnDatosSQLServer")
+                                    End Sub)
+
+            Dim columnas = {"IdProvincia FROM Localidades", "FechaNacimiento FROM Visitantes", "FechaVencimiento FROM CuentasCorrientesPagos",
+                "FechaCobro FROM Cheques", "FechaVencimiento FROM CuentasCorrientesProvPagos", "FechaLiquidacion FROM ComprasLiquidaciones"}
+            Assert.Equal({TrabajosTests.Exito}, v.Mensajes)
+            Assert.Equal(columnas.Select(Function(c) c & "="), columnas.Select(Function(c) c & "=" & s.Valor("SICAPv2", "SELECT " & c).ToString()))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Conceptos_SoloElGravadoLlevaAlicuota()
+        Using s As New Servidor()
+            s.Sembrar("SICAP", "Conceptos", 1, 1, "EsNoGravado", True)
+            s.Sembrar("SICAP", "Conceptos", 2, 2, "EsNoGravado", False)
+
+            Ventana.Migrar(s, "chbModuloCtaCteProv")
+
+            Dim alicuotas = s.Leer("SICAPv2", "SELECT Alicuota FROM Productos ORDER BY IdProducto").Rows.Cast(Of DataRow).Select(Function(r) CDec(r(0)))
+            Assert.Equal({0D, 21D}, alicuotas)
+        End Using
+    End Sub
+
+    ''' <summary>Without its Tareas table the destination's delete batch fails.</summary>
+    <Fact>
+    Public Sub BorrarDatos_SiFallaLoAvisaYPuedeReintentar()
+        Using s As New Servidor()
+            s.Ejecutar("SICAPv2", "DROP TABLE Tareas")
+
+            Dim v = Ventana.Usar(s, Sub(w)
+                                        w.Clic("btnBorrarDatos")
+                                        w.Clic("btnBorrarDatos")
+                                    End Sub)
+
+            Assert.Equal(2, v.Mensajes.Count)
+            Assert.All(v.Mensajes, Sub(m)
+                                       Assert.StartsWith("Problemas: ", m)
+                                       Assert.Contains("Tareas", m)
+                                   End Sub)
+        End Using
+    End Sub
+
     ''' <summary>A LibrosBancos row without IdSucursal makes its INSERT fail.</summary>
     <Theory>
     <InlineData(DialogResult.Yes, 1)>
