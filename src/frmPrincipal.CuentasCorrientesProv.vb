@@ -27,10 +27,10 @@ Partial Public Class frmPrincipal
         Dim SqlStr As String
         Dim IdProveedor As Long
         Dim _texto As New StringBuilder("")
-        Dim Com As New SqlDataAdapter
+        Dim Adaptador As New SqlDataAdapter
 
         Dim i As Long
-        Dim TablaIdx As Long
+        Dim TotalRegistros As Long
         Dim Tabla As DataTable
 
         Call IndicadorMigracionSQLServer(TablaActual)
@@ -48,12 +48,12 @@ Partial Public Class frmPrincipal
         ComaSQL.Connection = BaseDestino
         ComaSQL.CommandText = SqlStr
 
-        Com.SelectCommand = ComaSQL
-        Com.Fill(Tabla)
+        Adaptador.SelectCommand = ComaSQL
+        Adaptador.Fill(Tabla)
 
         Application.DoEvents()
 
-        TablaIdx = Tabla.Rows.Count
+        TotalRegistros = Tabla.Rows.Count
         ComaSQL.Connection = BaseFinal
 
         ' The target is cleared only after the source has been read, so a failed SELECT leaves the
@@ -63,7 +63,7 @@ Partial Public Class frmPrincipal
         ComaSQL.CommandText = SqlStr
         ComaSQL.ExecuteNonQuery()
 
-        For i = 1 To TablaIdx
+        For i = 1 To TotalRegistros
 
             ' Cancelling aborts with an exception. Rows already inserted stay, since nothing here
             ' runs inside a transaction.
@@ -74,8 +74,8 @@ Partial Public Class frmPrincipal
             ' i starts at 1, so the value ranges from 1 to 100; for example, row 3 of 8 gives
             ' Int(37.5) = 37. With an empty source the loop does not run, so there is no division
             ' by zero.
-            prgRegistros.Value = Int(i / TablaIdx * 100)
-            lblAvanceRegistros.Text = i.ToString & " / " & TablaIdx
+            prgRegistros.Value = Int(i / TotalRegistros * 100)
+            lblAvanceRegistros.Text = i.ToString & " / " & TotalRegistros
             ' Lets pending UI events run, so the labels repaint and CancelarProceso can change
             ' between rows.
             Application.DoEvents()
@@ -159,10 +159,10 @@ Partial Public Class frmPrincipal
 
         Dim SqlStr As String
         Dim _texto As New StringBuilder("")
-        Dim Com As New SqlDataAdapter
+        Dim Adaptador As New SqlDataAdapter
 
         Dim i As Long
-        Dim TablaIdx As Long
+        Dim TotalRegistros As Long
         Dim Tabla As DataTable
         Dim IdProveedor As Long
 
@@ -178,12 +178,12 @@ Partial Public Class frmPrincipal
         ComaSQL.Connection = BaseDestino
         ComaSQL.CommandText = SqlStr
 
-        Com.SelectCommand = ComaSQL
-        Com.Fill(Tabla)
+        Adaptador.SelectCommand = ComaSQL
+        Adaptador.Fill(Tabla)
 
         Application.DoEvents()
 
-        TablaIdx = Tabla.Rows.Count
+        TotalRegistros = Tabla.Rows.Count
         ComaSQL.Connection = BaseFinal
 
         SqlStr = "DELETE FROM CuentasCorrientesProvPagos"
@@ -205,14 +205,14 @@ Partial Public Class frmPrincipal
         ComaSQL.ExecuteNonQuery()
 
 
-        For i = 1 To TablaIdx
+        For i = 1 To TotalRegistros
 
             If CancelarProceso Then
                 Throw New Exception("Proceso Cancelado por el Usuario")
             End If
 
-            prgRegistros.Value = Int(i / TablaIdx * 100)
-            lblAvanceRegistros.Text = i.ToString & " / " & TablaIdx
+            prgRegistros.Value = Int(i / TotalRegistros * 100)
+            lblAvanceRegistros.Text = i.ToString & " / " & TotalRegistros
             Application.DoEvents()
 
             IdProveedor = GetIdProveedor(Tabla.Rows(i - 1).Item("TipoDocProveedor").ToString.Trim, Tabla.Rows(i - 1).Item("NroDocProveedor").ToString)
@@ -334,10 +334,10 @@ Partial Public Class frmPrincipal
 
         Dim SqlStr As String
         Dim _texto As New StringBuilder("")
-        Dim Com As New SqlDataAdapter
+        Dim Adaptador As New SqlDataAdapter
 
         Dim i As Long
-        Dim TablaIdx As Long
+        Dim TotalRegistros As Long
         Dim Tabla As DataTable
         Dim IdProveedor As Long
 
@@ -353,24 +353,24 @@ Partial Public Class frmPrincipal
         ComaSQL.Connection = BaseDestino
         ComaSQL.CommandText = SqlStr
 
-        Com.SelectCommand = ComaSQL
-        Com.Fill(Tabla)
+        Adaptador.SelectCommand = ComaSQL
+        Adaptador.Fill(Tabla)
 
         Application.DoEvents()
 
-        TablaIdx = Tabla.Rows.Count
+        TotalRegistros = Tabla.Rows.Count
         ComaSQL.Connection = BaseFinal
 
         ' No DELETE runs before this loop. The target table is expected to have been emptied
         ' already by MigrarTablaCuentasCorrientesProv.
-        For i = 1 To TablaIdx
+        For i = 1 To TotalRegistros
 
             If CancelarProceso Then
                 Throw New Exception("Proceso Cancelado por el Usuario")
             End If
 
-            prgRegistros.Value = Int(i / TablaIdx * 100)
-            lblAvanceRegistros.Text = i.ToString & " / " & TablaIdx
+            prgRegistros.Value = Int(i / TotalRegistros * 100)
+            lblAvanceRegistros.Text = i.ToString & " / " & TotalRegistros
             Application.DoEvents()
 
             IdProveedor = GetIdProveedor(Tabla.Rows(i - 1).Item("TipoDocProveedor").ToString.Trim, Tabla.Rows(i - 1).Item("NroDocProveedor").ToString)
@@ -489,10 +489,10 @@ Partial Public Class frmPrincipal
 
         Dim SqlStr As String
         Dim _texto As New StringBuilder("")
-        Dim Com As New SqlDataAdapter
+        Dim Adaptador As New SqlDataAdapter
 
         Dim i As Long
-        Dim TablaIdx As Long
+        Dim TotalRegistros As Long
         Dim Tabla As DataTable
         Dim IdProveedor As Long
 
@@ -508,24 +508,24 @@ Partial Public Class frmPrincipal
         ComaSQL.Connection = BaseDestino
         ComaSQL.CommandText = SqlStr
 
-        Com.SelectCommand = ComaSQL
-        Com.Fill(Tabla)
+        Adaptador.SelectCommand = ComaSQL
+        Adaptador.Fill(Tabla)
 
         Application.DoEvents()
 
-        TablaIdx = Tabla.Rows.Count
+        TotalRegistros = Tabla.Rows.Count
         ComaSQL.Connection = BaseFinal
 
         ' No DELETE runs before this loop. The target table is expected to have been emptied
         ' already by MigrarTablaCuentasCorrientesProv.
-        For i = 1 To TablaIdx
+        For i = 1 To TotalRegistros
 
             If CancelarProceso Then
                 Throw New Exception("Proceso Cancelado por el Usuario")
             End If
 
-            prgRegistros.Value = Int(i / TablaIdx * 100)
-            lblAvanceRegistros.Text = i.ToString & " / " & TablaIdx
+            prgRegistros.Value = Int(i / TotalRegistros * 100)
+            lblAvanceRegistros.Text = i.ToString & " / " & TotalRegistros
             Application.DoEvents()
 
             IdProveedor = GetIdProveedor(Tabla.Rows(i - 1).Item("TipoDocProveedor").ToString.Trim, Tabla.Rows(i - 1).Item("NroDocProveedor").ToString)

@@ -300,9 +300,9 @@ Partial Public Class frmPrincipal
     ''' row returned is used.
     ''' </summary>
     Public Function GetIdClientexPropietario(TipoDocPropietario As String, NroDocPropietario As Int64) As Int64
-        Dim Myparams As New System.Text.StringBuilder("")
+        Dim sql As New System.Text.StringBuilder("")
         Dim sqlDa As New SqlClient.SqlDataAdapter
-        With Myparams
+        With sql
             .Length = 0
             ' The document number is an Int64, so concatenating it can only insert digits. The
             ' document type goes through a parameter.
@@ -312,7 +312,7 @@ Partial Public Class frmPrincipal
         Dim dtID As New DataTable()
 
         ComaSQL.Connection = BaseFinal
-        ComaSQL.CommandText = Myparams.ToString
+        ComaSQL.CommandText = sql.ToString
         ' ComaSQL is shared by the lookups, so its parameters are cleared before and after use so
         ' no other query inherits them.
         ComaSQL.Parameters.Clear()
@@ -322,23 +322,23 @@ Partial Public Class frmPrincipal
         sqlDa.Fill(dtID)
         ComaSQL.Parameters.Clear()
 
-        Dim RegistrosDevueltos As Int64 = 0
+        Dim IdCliente As Int64 = 0
 
         If dtID.Rows.Count > 0 Then
             ' A NULL IdCliente converts to an empty string and is returned as 0.
             If Not String.IsNullOrEmpty(dtID.Rows(0).Item("IdCliente").ToString) Then
-                RegistrosDevueltos = Int64.Parse(dtID.Rows(0).Item("IdCliente").ToString)
+                IdCliente = Int64.Parse(dtID.Rows(0).Item("IdCliente").ToString)
             End If
         End If
-        Return RegistrosDevueltos
+        Return IdCliente
     End Function
     ''' <summary>
     ''' Returns 0 when no supplier matches, otherwise the first row's IdProveedor.
     ''' </summary>
     Public Function GetIdProveedor(TipoDocProveedor As String, NroDocProveedor As Int64) As Int64
-        Dim Myparams As New System.Text.StringBuilder("")
+        Dim sql As New System.Text.StringBuilder("")
         Dim sqlDa As New SqlClient.SqlDataAdapter
-        With Myparams
+        With sql
             .Length = 0
             .Append("SELECT IdProveedor  FROM Proveedores WHERE TipoDocProveedor = @TipoDocProveedor AND NroDocProveedor = " & NroDocProveedor)
         End With
@@ -346,19 +346,19 @@ Partial Public Class frmPrincipal
         Dim dtID As New DataTable()
 
         ComaSQL.Connection = BaseFinal
-        ComaSQL.CommandText = Myparams.ToString
+        ComaSQL.CommandText = sql.ToString
         ComaSQL.Parameters.Clear()
         ComaSQL.Parameters.AddWithValue("@TipoDocProveedor", If(TipoDocProveedor, ""))
         sqlDa.SelectCommand = ComaSQL
         sqlDa.Fill(dtID)
         ComaSQL.Parameters.Clear()
 
-        Dim RegistrosDevueltos As Int64 = 0
+        Dim IdProveedor As Int64 = 0
 
         If dtID.Rows.Count > 0 Then
-            RegistrosDevueltos = Int64.Parse(dtID.Rows(0).Item("IdProveedor").ToString)
+            IdProveedor = Int64.Parse(dtID.Rows(0).Item("IdProveedor").ToString)
         End If
-        Return RegistrosDevueltos
+        Return IdProveedor
     End Function
     ''' <summary>
     ''' Returns the highest IdCliente in Clientes, or 0 when it has no clients.
@@ -381,9 +381,9 @@ Partial Public Class frmPrincipal
     ''' SQL text as given.
     ''' </summary>
     Public Function GetCantidadRegistros(tabla As String) As Integer
-        Dim Myparams As New System.Text.StringBuilder("")
+        Dim sql As New System.Text.StringBuilder("")
         Dim sqlDa As New SqlClient.SqlDataAdapter
-        With Myparams
+        With sql
             .Length = 0
             .Append("SELECT * FROM " & tabla)
         End With
@@ -391,7 +391,7 @@ Partial Public Class frmPrincipal
         Dim dtID As New DataTable()
 
         ComaSQL.Connection = BaseFinal
-        ComaSQL.CommandText = Myparams.ToString
+        ComaSQL.CommandText = sql.ToString
         sqlDa.SelectCommand = ComaSQL
         sqlDa.Fill(dtID)
 

@@ -432,10 +432,10 @@ Partial Public Class frmPrincipal
     Public Sub MigrarTablaCuentasMovimientos(ByRef TablaActual As Long)
 
         Dim SqlStr As String
-        Dim Com As New SqlDataAdapter
+        Dim Adaptador As New SqlDataAdapter
 
         Dim i As Long
-        Dim TablaIdx As Long
+        Dim TotalRegistros As Long
         Dim Tabla As DataTable
         Dim IdProveedor As Long
 
@@ -450,12 +450,12 @@ Partial Public Class frmPrincipal
         ComaSQL.Connection = BaseDestino
         ComaSQL.CommandText = SqlStr
 
-        Com.SelectCommand = ComaSQL
-        Com.Fill(Tabla)
+        Adaptador.SelectCommand = ComaSQL
+        Adaptador.Fill(Tabla)
 
         Application.DoEvents()
 
-        TablaIdx = Tabla.Rows.Count
+        TotalRegistros = Tabla.Rows.Count
         ComaSQL.Connection = BaseFinal
 
         For Each SqlStr In New String() {"DELETE FROM ComprasProductos", "DELETE FROM ComprasLiquidaciones", "DELETE FROM " & lblTablaDestino.Text}
@@ -464,14 +464,14 @@ Partial Public Class frmPrincipal
             ComaSQL.ExecuteNonQuery()
         Next
 
-        For i = 1 To TablaIdx
+        For i = 1 To TotalRegistros
 
             If CancelarProceso Then
                 Throw New Exception("Proceso Cancelado por el Usuario")
             End If
 
-            prgRegistros.Value = Int(i / TablaIdx * 100)
-            lblAvanceRegistros.Text = i.ToString & " / " & TablaIdx
+            prgRegistros.Value = Int(i / TotalRegistros * 100)
+            lblAvanceRegistros.Text = i.ToString & " / " & TotalRegistros
             Application.DoEvents()
 
             IdProveedor = GetIdProveedor(Tabla.Rows(i - 1).Item("TipoDocProveedor").ToString.Trim, Tabla.Rows(i - 1).Item("NroDocProveedor").ToString)
