@@ -243,7 +243,7 @@ Partial Public Class frmPrincipal
                         .AppendLine("      ,CUIT = NULL")
                     End If
 
-                    .AppendLine(" ,Importe = " & TablaDatos.Rows(i - 1).Item("Importe").ToString().ToString())
+                    .AppendLine(" ,Importe = " & TablaDatos.Rows(i - 1).Item("Importe").ToString())
 
                     If Not String.IsNullOrEmpty(TablaDatos.Rows(i - 1).Item("NroPlanillaIngreso").ToString()) Then
 
@@ -324,7 +324,7 @@ Partial Public Class frmPrincipal
             Catch ex As Exception
                 ' Yes skips this row and moves on, leaving it missing or unchanged in the
                 ' destination. No aborts with a new exception that carries only the message.
-                If MessageBox.Show("Problemas " & lblTablaActual.Text & ": " & ex.Message & Chr(13) & SQL_Comando & Chr(13) & Chr(13) & " ¿ Continua ?", Me.Text, _
+                If MessageBox.Show("Problemas " & lblTablaActual.Text & ": " & ex.Message & vbCr & SQL_Comando & vbCr & vbCr & " ¿ Continua ?", Me.Text, _
                      MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1 _
                    ) = Windows.Forms.DialogResult.No Then
                     Throw New Exception(ex.Message)
@@ -466,7 +466,7 @@ Partial Public Class frmPrincipal
                     ComaSQL.ExecuteNonQuery()
                 End If
             Catch ex As Exception
-                If MessageBox.Show("Problemas " & lblTablaActual.Text & ": " & ex.Message & Chr(13) & SQL_Comando & Chr(13) & Chr(13) & " ¿ Continua ?", Me.Text, _
+                If MessageBox.Show("Problemas " & lblTablaActual.Text & ": " & ex.Message & vbCr & SQL_Comando & vbCr & vbCr & " ¿ Continua ?", Me.Text, _
                      MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1 _
                    ) = Windows.Forms.DialogResult.No Then
                     Throw New Exception(ex.Message)
@@ -601,7 +601,7 @@ Partial Public Class frmPrincipal
                     ComaSQL.ExecuteNonQuery()
                 End If
             Catch ex As Exception
-                If MessageBox.Show("Problemas " & Me.lblTablaActual.Text & ": " & ex.Message & Chr(13) & SQL_Comando & Chr(13) & Chr(13) & " ¿ Continua ?", Me.Text, _
+                If MessageBox.Show("Problemas " & Me.lblTablaActual.Text & ": " & ex.Message & vbCr & SQL_Comando & vbCr & vbCr & " ¿ Continua ?", Me.Text, _
                      MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1 _
                    ) = Windows.Forms.DialogResult.No Then
                     Throw New Exception(ex.Message)

@@ -10,8 +10,6 @@ Partial Public Class frmPrincipal
 
 #Region " Cuentas Corrientes Propietario "
 
-#Region " Cuentas Corrientes Propietario "
-
     Public Sub MigrarTablaCuentasCorrientesProp(ByRef TablaActual As Int64)
         IndicadorMigracionSQLServer(TablaActual)
         lblTablaActual.Text = Me.txtBaseDestino.Text & ".dbo.CtasCtesPropietarios"
@@ -310,7 +308,7 @@ Partial Public Class frmPrincipal
             Try
                 If query <> "" Then ComaSQL.ExecuteNonQuery()
             Catch ex As Exception
-                If MessageBox.Show("Problemas " & lblTablaActual.Text & ": " & ex.Message & Chr(13) & query & vbCr & vbCr & " ¿ Continua ?", Me.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1) = Windows.Forms.DialogResult.No Then Throw New Exception(ex.Message)
+                If MessageBox.Show("Problemas " & lblTablaActual.Text & ": " & ex.Message & vbCr & query & vbCr & vbCr & " ¿ Continua ?", Me.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1) = Windows.Forms.DialogResult.No Then Throw New Exception(ex.Message)
             End Try
 
 
@@ -320,7 +318,6 @@ Partial Public Class frmPrincipal
 
     End Sub
 
-#End Region
 #End Region
 
     Public Sub MigrarTablaCtasCtesPropietariosPagos(ByRef TablaActual As Int64)
@@ -465,7 +462,7 @@ Partial Public Class frmPrincipal
             Try
                 If query <> "" Then ComaSQL.ExecuteNonQuery()
             Catch ex As Exception
-                If MessageBox.Show("Problemas " & lblTablaActual.Text & ": " & ex.Message & Chr(13) & query & vbCr & vbCr & " ¿ Continua ?", Me.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1) = Windows.Forms.DialogResult.No Then Throw New Exception(ex.Message)
+                If MessageBox.Show("Problemas " & lblTablaActual.Text & ": " & ex.Message & vbCr & query & vbCr & vbCr & " ¿ Continua ?", Me.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1) = Windows.Forms.DialogResult.No Then Throw New Exception(ex.Message)
             End Try
 
         Next

@@ -100,7 +100,7 @@ Partial Public Class frmPrincipal
             Catch ex As Exception
                 ' Yes, the default button, skips the failed row and goes on. No rethrows with only
                 ' the original message, which ends the migration.
-                Select Case MessageBox.Show("Problemas " & Me.lblTablaActual.Text & ": " & ex.Message & Chr(13) & sSQL & Chr(13) & Chr(13) & " ¿ Continua ?", Me.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1)
+                Select Case MessageBox.Show("Problemas " & Me.lblTablaActual.Text & ": " & ex.Message & vbCr & sSQL & vbCr & vbCr & " ¿ Continua ?", Me.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1)
                     Case DialogResult.No
                         Throw New Exception(ex.Message)
                 End Select
@@ -206,7 +206,7 @@ Partial Public Class frmPrincipal
             Try
                 If sSQL <> "" Then ComaSQL.ExecuteNonQuery()
             Catch ex As Exception
-                Select Case MessageBox.Show("Problemas " & Me.lblTablaActual.Text & ": " & ex.Message & Chr(13) & sSQL & Chr(13) & Chr(13) & " ¿ Continua ?", Me.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1)
+                Select Case MessageBox.Show("Problemas " & Me.lblTablaActual.Text & ": " & ex.Message & vbCr & sSQL & vbCr & vbCr & " ¿ Continua ?", Me.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1)
                     Case DialogResult.No
                         Throw New Exception(ex.Message)
                 End Select
@@ -322,7 +322,7 @@ Partial Public Class frmPrincipal
             Try
                 If sSQL <> "" Then ComaSQL.ExecuteNonQuery()
             Catch ex As Exception
-                Select Case MessageBox.Show("Problemas " & Me.lblTablaActual.Text & ": " & ex.Message & Chr(13) & sSQL & Chr(13) & Chr(13) & " ¿ Continua ?", Me.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1)
+                Select Case MessageBox.Show("Problemas " & Me.lblTablaActual.Text & ": " & ex.Message & vbCr & sSQL & vbCr & vbCr & " ¿ Continua ?", Me.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1)
                     Case DialogResult.No
                         Throw New Exception(ex.Message)
                 End Select
@@ -443,7 +443,7 @@ Partial Public Class frmPrincipal
             Try
                 If sSQL <> "" Then ComaSQL.ExecuteNonQuery()
             Catch ex As Exception
-                Select Case MessageBox.Show("Problemas " & Me.lblTablaActual.Text & ": " & ex.Message & Chr(13) & sSQL & Chr(13) & Chr(13) & " ¿ Continua ?", Me.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1)
+                Select Case MessageBox.Show("Problemas " & Me.lblTablaActual.Text & ": " & ex.Message & vbCr & sSQL & vbCr & vbCr & " ¿ Continua ?", Me.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1)
                     Case DialogResult.No
                         Throw New Exception(ex.Message)
                 End Select
@@ -590,7 +590,7 @@ Partial Public Class frmPrincipal
             Try
                 If sSQL <> "" Then ComaSQL.ExecuteNonQuery()
             Catch ex As Exception
-                Select Case MessageBox.Show("Problemas " & Me.lblTablaActual.Text & ": " & ex.Message & Chr(13) & sSQL & Chr(13) & Chr(13) & " ¿ Continua ?", Me.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1)
+                Select Case MessageBox.Show("Problemas " & Me.lblTablaActual.Text & ": " & ex.Message & vbCr & sSQL & vbCr & vbCr & " ¿ Continua ?", Me.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1)
                     Case DialogResult.No
                         Throw New Exception(ex.Message)
                 End Select

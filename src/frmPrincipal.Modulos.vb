@@ -326,16 +326,16 @@ Partial Public Class frmPrincipal
         ' BaseDestino connection. Changing how the label is built changes the query.
         Dim sSql As String = "SELECT * FROM " & lblTablaActual.Text
 
-        Dtb = Nothing
-        Dtb = New DataTable
+        dtb = Nothing
+        dtb = New DataTable
         ComaSQL.Connection = BaseDestino
         ComaSQL.CommandText = sSql
-        Dap.SelectCommand = ComaSQL
+        dap.SelectCommand = ComaSQL
         ' The whole source table is loaded into memory before any row is written.
-        Dap.Fill(Dtb)
+        dap.Fill(dtb)
         Application.DoEvents()
 
-        cantidad = Dtb.Rows.Count
+        cantidad = dtb.Rows.Count
         ' Reads go through BaseDestino and every write below goes through BaseFinal.
         ComaSQL.Connection = BaseFinal
 
@@ -357,7 +357,7 @@ Partial Public Class frmPrincipal
             ' The existence check uses its own command so ComaSQL's parameters for the write are
             ' not disturbed.
             Comma = New SqlCommand("SELECT count(*) FROM Localidades Where IdLocalidad = @IdLocalidad", BaseFinal)
-            Comma.Parameters.AddWithValue("@IdLocalidad", Dtb.Rows(i - 1).Item("IdLocalidad"))
+            Comma.Parameters.AddWithValue("@IdLocalidad", dtb.Rows(i - 1).Item("IdLocalidad"))
             Reader = Comma.ExecuteReader
             Reader.Read()
 
@@ -373,10 +373,10 @@ Partial Public Class frmPrincipal
             ' Parameters are rebuilt for every row so values from the previous row never carry
             ' over.
             ComaSQL.Parameters.Clear()
-            ComaSQL.Parameters.AddWithValue("@IdLocalidad", Dtb.Rows(i - 1).Item("IdLocalidad"))
-            ComaSQL.Parameters.AddWithValue("@NombreLocalidad", Dtb.Rows(i - 1).Item("NombreLocalidad").ToString)
-            If Not Dtb.Rows(i - 1).Item("IdProvincia") Is DBNull.Value Then
-                ComaSQL.Parameters.AddWithValue("@IdProvincia", Dtb.Rows(i - 1).Item("IdProvincia").ToString)
+            ComaSQL.Parameters.AddWithValue("@IdLocalidad", dtb.Rows(i - 1).Item("IdLocalidad"))
+            ComaSQL.Parameters.AddWithValue("@NombreLocalidad", dtb.Rows(i - 1).Item("NombreLocalidad").ToString)
+            If Not dtb.Rows(i - 1).Item("IdProvincia") Is DBNull.Value Then
+                ComaSQL.Parameters.AddWithValue("@IdProvincia", dtb.Rows(i - 1).Item("IdProvincia").ToString)
             End If
             If Not blnExiste Then
                 With sql
@@ -389,7 +389,7 @@ Partial Public Class frmPrincipal
                     .Append("VALUES(")
                     .Append("@IdLocalidad, ")
 
-                    If Dtb.Rows(i - 1).Item("IdProvincia") Is DBNull.Value Then
+                    If dtb.Rows(i - 1).Item("IdProvincia") Is DBNull.Value Then
                         .Append("null, ")
                     Else
                         .Append("@IdProvincia, ")
@@ -403,7 +403,7 @@ Partial Public Class frmPrincipal
                     .Append(" UPDATE  ")
                     .Append("Localidades  ")
                     .Append("SET  ")
-                    If Dtb.Rows(i - 1).Item("IdProvincia") Is DBNull.Value Then
+                    If dtb.Rows(i - 1).Item("IdProvincia") Is DBNull.Value Then
                         .Append("IdProvincia = null, ")
                     Else
                         .Append("IdProvincia = @IdProvincia, ")
@@ -423,7 +423,7 @@ Partial Public Class frmPrincipal
             Try
                 ComaSQL.ExecuteNonQuery()
             Catch ex As Exception
-                If MessageBox.Show("Problemas " & lblTablaActual.Text & ": " & ex.Message & Chr(13) & sSql & Chr(13) & Chr(13) & " ¿ Continua ?", Me.Text, MessageBoxButtons.YesNo, _
+                If MessageBox.Show("Problemas " & lblTablaActual.Text & ": " & ex.Message & vbCr & sSql & vbCr & vbCr & " ¿ Continua ?", Me.Text, MessageBoxButtons.YesNo, _
                     MessageBoxIcon.Question, MessageBoxDefaultButton.Button1) = Windows.Forms.DialogResult.No Then
                     Throw New Exception(ex.Message)
                 End If
@@ -432,7 +432,7 @@ Partial Public Class frmPrincipal
         ' Clearing after the loop leaves ComaSQL without parameters for the next table.
         ComaSQL.Parameters.Clear()
 
-        CargarTabla("Localidades", lblTablaDestino.Text, Dtb.Rows.Count)
+        CargarTabla("Localidades", lblTablaDestino.Text, dtb.Rows.Count)
 
     End Sub
 
@@ -567,7 +567,7 @@ Partial Public Class frmPrincipal
             Try
                 ComaSQL.ExecuteNonQuery()
             Catch ex As Exception
-                If MessageBox.Show("Problemas " & lblTablaActual.Text & ": " & ex.Message & Chr(13) & sSql & Chr(13) & Chr(13) & " ¿ Continua ?", Me.Text, MessageBoxButtons.YesNo, _
+                If MessageBox.Show("Problemas " & lblTablaActual.Text & ": " & ex.Message & vbCr & sSql & vbCr & vbCr & " ¿ Continua ?", Me.Text, MessageBoxButtons.YesNo, _
                     MessageBoxIcon.Question, MessageBoxDefaultButton.Button1) = Windows.Forms.DialogResult.No Then
                     Throw New Exception(ex.Message)
                 End If
@@ -712,7 +712,7 @@ Partial Public Class frmPrincipal
             Try
                 ComaSQL.ExecuteNonQuery()
             Catch ex As Exception
-                If MessageBox.Show("Problemas " & lblTablaActual.Text & ": " & ex.Message & Chr(13) & sSql & Chr(13) & Chr(13) & " ¿ Continua ?", Me.Text, MessageBoxButtons.YesNo, _
+                If MessageBox.Show("Problemas " & lblTablaActual.Text & ": " & ex.Message & vbCr & sSql & vbCr & vbCr & " ¿ Continua ?", Me.Text, MessageBoxButtons.YesNo, _
                     MessageBoxIcon.Question, MessageBoxDefaultButton.Button1) = Windows.Forms.DialogResult.No Then
                     Throw New Exception(ex.Message)
                 End If

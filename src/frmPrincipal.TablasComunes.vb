@@ -86,7 +86,7 @@ Partial Public Class frmPrincipal
             Try
                 If sSql <> "" Then ComaSQL.ExecuteNonQuery()
             Catch ex As Exception
-                If MessageBox.Show("Problemas " & lblTablaActual.Text & ": " & ex.Message & Chr(13) & sSql & Chr(13) & Chr(13) & " ¿ Continua ?", Me.Text, MessageBoxButtons.YesNo, _
+                If MessageBox.Show("Problemas " & lblTablaActual.Text & ": " & ex.Message & vbCr & sSql & vbCr & vbCr & " ¿ Continua ?", Me.Text, MessageBoxButtons.YesNo, _
                     MessageBoxIcon.Question, MessageBoxDefaultButton.Button1) = Windows.Forms.DialogResult.No Then
                     Throw New Exception(ex.Message)
                 End If
@@ -414,7 +414,7 @@ Partial Public Class frmPrincipal
             Try
                 ComaSQL.ExecuteNonQuery()
             Catch ex As Exception
-                If MessageBox.Show("Problemas " & lblTablaActual.Text & ": " & ex.Message & Chr(13) & query & vbCr & vbCr & " ¿ Continua ?", Me.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1) = Windows.Forms.DialogResult.No Then Throw New Exception(ex.Message)
+                If MessageBox.Show("Problemas " & lblTablaActual.Text & ": " & ex.Message & vbCr & query & vbCr & vbCr & " ¿ Continua ?", Me.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1) = Windows.Forms.DialogResult.No Then Throw New Exception(ex.Message)
             End Try
 
         Next
