@@ -15,7 +15,7 @@ Partial Public Class frmPrincipal
 
 #Region "Tablas"
 
-#Region "Ventas"
+#Region "Compras"
 
     ''' <summary>
     ''' Copies MovimientosLiquidaciones from the BaseDestino database into ComprasLiquidaciones on
@@ -595,7 +595,7 @@ Partial Public Class frmPrincipal
         Return Nombre
     End Function
 
-#End Region ' Ventas
+#End Region ' Compras
 
 
 #End Region ' Tablas
